@@ -153,8 +153,9 @@ Public Class Architecture
     ''' <remarks></remarks>
     Public Function Adaptibility(ByRef missionsegs As List(Of MissionSegment)) As Integer
         ' Positions in missionsegselect map to adaptForm._optionalmissionsegs by index, so that
-        ' list must be in the same order and at least this long. With no segments, CalAdapt
-        ' indexes -1 and throws.
+        ' list must be in the same order and at least this long. The flags are rebuilt on every
+        ' call. With no segments, CalAdapt indexes -1 and throws.
+        missionsegselect.Clear()
         For i As UInt32 = 1 To missionsegs.Count
             missionsegselect.Add(False)
         Next
