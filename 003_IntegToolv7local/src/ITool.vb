@@ -3,7 +3,7 @@ Imports System.Net.Sockets
 
 
 Public Class ITool
-    Private _jobscriptFilename As String
+    Private _jobscriptFilename As String = "jobscript.xml"
     Private xmlDoc As XmlDocument
 
     Dim DefaultTimeout As TimeSpan
