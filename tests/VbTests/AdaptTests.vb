@@ -39,6 +39,13 @@ Public Class AdaptTests
     End Sub
 
     <Fact>
+    Public Sub CopyOutputPutsEveryLineOnTheClipboard()
+        Dim f = LoadedForm("Button1_Click")
+        Click(f, "CopyButton_Click")
+        Assert.Equal(String.Join(vbCrLf, Lines(f)) & vbCrLf, Clipboard.GetText())
+    End Sub
+
+    <Fact>
     Public Sub PrevAlgoPressedTwiceGivesTheSameScores()
         Dim f = LoadedForm("ReadArchs_Click")
         Click(f, "JulyAlgo_Click")
