@@ -409,12 +409,12 @@ Public Class Platform
                 inGuarantees = True
             Else
                 If inAssumptions Or inGuarantees Then
+                    ' The if or else line itself is appended to the constraint further down.
                     If curword.Equals("if", StringComparison.OrdinalIgnoreCase) Then
-                        curConstr = oneline
+                        curConstr = String.Empty
                         inIfStatement = True
                     End If
                     If curword.Equals("else", StringComparison.OrdinalIgnoreCase) Then
-                        curConstr += oneline
                         inElseStatement = True
                     End If
                 End If
