@@ -610,8 +610,9 @@ namespace Adaptv6_6local
             // Each missseg has a selection attribute
             UInt32 msgnum = (UInt32) missionsegs.Count;
             // Starts at 1 and runs to msgnum inclusive, so exactly msgnum flags are appended, one
-            // per mission segment. Flags are appended on every call and never cleared, so a second
-            // call on the same Architecture grows the list to twice the segment count.
+            // per mission segment. The list is cleared first, so every call starts from the same
+            // flags.
+            missionsegselect.Clear();
             for ( UInt32 ij = (UInt32) engBenefit; ij <= msgnum; ij++ )
             {
                 missionsegselect.Add(false); // by default, these are not supported
@@ -963,6 +964,51 @@ namespace Adaptv6_6local
 
     
     
+
+    public class PParam : Param
+    {
+        public PParam( String paramName, String dataType )
+            :
+            base(paramName, dataType)
+        {
+        }
+    }
+
+    // A set of mission segments; required when its segments make it so
+    public class MSCombination
+    {
+        public List<MissionSegment> _msCombinations;
+        public bool _isRequired;
+
+        public MSCombination()
+        {
+            _msCombinations = new List<MissionSegment>();
+            _isRequired = false;
+        }
+
+        public void Add( MissionSegment mseg )
+        {
+            _msCombinations.Add(mseg);
+        }
+
+        // Compares by reference
+        public bool Contain( ref MissionSegment ms )
+        {
+            return _msCombinations.Contains(ms);
+        }
+
+        // Sum of the benefits of the selected positions of optMS
+        public static int Benefit( ref List<bool> missionsegselect, ref List<MissionSegment> optMS )
+        {
+            int b = 0;
+            for (int pointer = 0; pointer < missionsegselect.Count; pointer++)
+            {
+                if (missionsegselect[pointer])
+                    b += optMS[pointer].Benefit;
+            }
+            return b;
+        }
+    }
 
     public class MissionSegment
     {
