@@ -81,7 +81,7 @@ Public Module MessageServer
         Loop
     End Function
 
-    Public Function Answer(ByVal target As String, ByVal body As String, ByVal repository As String) As String
+    Private Function Answer(ByVal target As String, ByVal body As String, ByVal repository As String) As String
         If target.StartsWith("run://", StringComparison.OrdinalIgnoreCase) Then
             Dim hostPort As String() = target.Substring(6).TrimEnd("/"c).Split(":"c)
             Return "<reply target=""" & target & """ success=""" & Deliver(hostPort(0), Integer.Parse(hostPort(1)), body).ToString().ToLower() & """/>"

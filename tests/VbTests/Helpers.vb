@@ -47,9 +47,6 @@ Public Module Helpers
     ''' <summary>
     ''' A peer that accepts one connection on port and gives back what it carried.
     ''' </summary>
-    ''' <summary>
-    ''' Runs action and closes each message box it shows, returning their texts.
-    ''' </summary>
     Public Function Peer(port As Integer) As Threading.Tasks.Task(Of String)
         Dim lis As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, port)
         lis.Start()
@@ -67,6 +64,9 @@ Public Module Helpers
         Return doc.DocumentElement
     End Function
 
+    ''' <summary>
+    ''' Runs action and closes each message box it shows, returning their texts.
+    ''' </summary>
     Public Function MessageBoxesOf(action As Action) As List(Of String)
         Dim texts As New List(Of String)
         Dim timer As New Timer With {.Interval = 100}
