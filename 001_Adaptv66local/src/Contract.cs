@@ -583,11 +583,13 @@ namespace Adaptv6_6local
             // lines of commands as one architecture;
             string[] lines = oneline.Split((";".ToCharArray()));
 
-            // A trailing ';' produces an empty final piece, and pieces with fewer than three
-            // comma-separated words make words[1] or words[2] throw. Text before the first ':' in
-            // the first word is dropped.
+            // An empty piece, such as the one after a trailing ';', is skipped; a piece with fewer
+            // than three comma-separated words makes words[1] or words[2] throw. Text before the
+            // first ':' in the first word is dropped.
             foreach (string s in lines)
             {
+                if (s.Trim().Length == 0)
+                    continue;
                 string[] words = s.Split((",".ToCharArray()));
                 string gname = words[0].Substring((words[0].IndexOf(":") + 1)).Trim();
                 Architecture self = this;

@@ -130,12 +130,13 @@ Public Class Architecture
 
     ''' <summary>
     ''' Expects "prefix:gen, conn, load" pieces separated by ';'. Text up to the first ':' of each
-    ''' piece is dropped. Each piece needs three comma fields, so an empty piece, such as one after
-    ''' a trailing ';', throws.
+    ''' piece is dropped. Each piece needs three comma fields; an empty piece, such as one after a
+    ''' trailing ';', is skipped.
     ''' </summary>
     Public Sub EPS_ParseArch(ByVal oneline As String)
         Dim onelineArray As String() = oneline.Split(";".ToCharArray())
         For Each s As String In onelineArray
+            If s.Trim() = "" Then Continue For
             Dim sArray As String() = s.Split(",".ToCharArray())
             Dim genString As String = sArray(0).Substring(sArray(0).IndexOf(":") + 1).Trim
             Dim gcl = New GCL(Me, genString, sArray(1).Trim(), sArray(2).Trim())

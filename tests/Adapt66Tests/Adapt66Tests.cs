@@ -109,4 +109,13 @@ public class Adapt66Tests
         f._archs[0].FindAllSupportedMissions(ref all);
         Assert.Equal(new[] { takeOff, all[2] }, f._archs[0]._supportedMSCs);
     }
+
+    [Fact]
+    public void EpsArchitectureLineMayEndWithASemicolon()
+    {
+        var shared = new SharedCompInsts();
+        var arch = new Architecture(ref shared);
+        arch.EPS_ParseArch("a:genX, ctrlX, posA; genY, ctrlY, posB;");
+        Assert.Equal(2, ((List<GCL>)typeof(Architecture).GetField("_gcls", Flags).GetValue(arch)).Count);
+    }
 }

@@ -118,4 +118,11 @@ Public Class AdaptTests
         Assert.Equal(40, Architecture.SWCost(small, large))
         Assert.Equal(0, Architecture.SWCost(large, small))
     End Sub
+
+    <Fact>
+    Public Sub EpsArchitectureLineMayEndWithASemicolon()
+        Dim arch As New Architecture(New SharedCompInsts())
+        arch.EPS_ParseArch("a:genX, ctrlX, posA; genY, ctrlY, posB;")
+        Assert.Equal(2, Member(arch, "_gcls").Count)
+    End Sub
 End Class
