@@ -307,10 +307,14 @@ Public Class Platform
         Dim reader As System.IO.StreamReader = New System.IO.StreamReader(filename)
         Dim line As String
 
-        While reader.Peek() >= 0
-            line = reader.ReadLine()
-            ParsePlatformOneline(line)
-        End While
+        Try
+            While reader.Peek() >= 0
+                line = reader.ReadLine()
+                ParsePlatformOneline(line)
+            End While
+        Finally
+            reader.Close()
+        End Try
 
 
         'Catches any global rules not near the beginning
@@ -318,7 +322,6 @@ Public Class Platform
         ' One Rule holding all global rule text is always added, even when the file has no rules
         ' section.
         Rules.Add(curGlobalRules)
-        reader.Close()
 
 
     End Sub
@@ -357,9 +360,11 @@ Public Class Platform
 
         'Currently all global rules are located at top of file.  All global rules are lumped together
         If curword.Equals("rules", StringComparison.OrdinalIgnoreCase) Then
-            ' inGlobalRules is never cleared, so every line after the first "rules" line goes into
-            ' the global rule text.
+            ' Every line from the "rules" line up to the next component goes into the global rule
+            ' text.
             inGlobalRules = True
+        ElseIf curword.StartsWith("Component", StringComparison.OrdinalIgnoreCase) Then
+            inGlobalRules = False
         End If
         If inGlobalRules Then
             ' Lines are joined with no separator between them.

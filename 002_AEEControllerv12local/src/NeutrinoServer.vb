@@ -38,10 +38,12 @@ Public Class NeutrinoServer
     End Sub
 
     ''' <summary>
-    ''' Replaces tCli and nStream with a new connection, so every send opens its own connection.
+    ''' Closes the last connection and opens a new one in tCli and nStream, so every send opens its
+    ''' own connection.
     ''' </summary>
     Public Shared Sub Init()
 
+        If tCli IsNot Nothing Then tCli.Close()
         tCli = New TcpClient
 
         tCli.Connect(TomcatServerHost, TomcatServerPort)
@@ -56,7 +58,8 @@ Public Class NeutrinoServer
     End Sub
 
     ''' <summary>
-    ''' Blocks until a client connects, then does a single Read.
+    ''' Blocks until a client connects, then reads until the command is a whole XML document or the
+    ''' client closes, and closes the connection.
     ''' </summary>
     Public Shared Function GetTomcatCommand() As String
 
@@ -70,12 +73,14 @@ Public Class NeutrinoServer
             Dim data(tli.ReceiveBufferSize) As Byte
 
             Dim eventData As String = Nothing
+            Dim bytesRead As Integer
 
-            readStream.Read(data, 0, tli.ReceiveBufferSize)
-
-            ' The whole buffer is decoded, so bytes not filled by the Read come back as NUL
-            ' characters.
-            eventData = System.Text.Encoding.ASCII.GetString(data)
+            Do
+                bytesRead = readStream.Read(data, 0, tli.ReceiveBufferSize)
+                ' Only the bytes this Read filled are decoded.
+                eventData += System.Text.Encoding.ASCII.GetString(data, 0, bytesRead)
+            Loop While bytesRead > 0 And Not IsWholeDocument(eventData)
+            tli.Close()
 
             Return eventData
 
@@ -152,7 +157,8 @@ Public Class NeutrinoServer
     End Sub
 
     ''' <summary>
-    ''' Reads on the connection opened by the last Send, until no data is waiting, then closes it.
+    ''' Reads on the connection opened by the last Send, until no data is waiting and the reply is a
+    ''' whole XML document (or the server closes), then closes it.
     ''' </summary>
     Public Shared Function Recv() As XmlDocument
 
@@ -164,14 +170,16 @@ Public Class NeutrinoServer
         Do
             bytesRead = nStream.Read(recvBuffer, 0, MAXBUFFERSIZE)
             read += (System.Text.Encoding.ASCII.GetString(recvBuffer, 0, bytesRead))
-        Loop While (nStream.DataAvailable)
+        Loop While nStream.DataAvailable Or (bytesRead > 0 And Not IsWholeDocument(read))
 
 
         Dim newPlanDoc As New XmlDocument()
         newPlanDoc.XmlResolver = Nothing
-        newPlanDoc.LoadXml(read)
-
-        tCli.Close()
+        Try
+            newPlanDoc.LoadXml(read)
+        Finally
+            tCli.Close()
+        End Try
 
         Return newPlanDoc
 
@@ -206,9 +214,8 @@ Public Class NeutrinoServer
         Dim doc As XmlDocument = New XmlDocument()
         doc.XmlResolver = Nothing
 
-        ' msg is inserted as raw XML, so "<" or "&" in it makes LoadXml throw, e.g. code 0 and
-        ' "done" give <status code="0">done</status>.
-        doc.LoadXml("<status code=""" + code.ToString + """>" + msg + "</status>")
+        ' msg is inserted as escaped text, e.g. code 0 and "done" give <status code="0">done</status>.
+        doc.LoadXml("<status code=""" + code.ToString + """>" + System.Security.SecurityElement.Escape(msg) + "</status>")
 
 		Dim n As XmlElement = doc.DocumentElement
 		' This target goes in the POST line, while the connection still goes to
@@ -217,5 +224,19 @@ Public Class NeutrinoServer
         Send(n, taskOwnerLine)
 
     End Sub
+
+    ''' <summary>
+    ''' True once text holds one whole XML document, so a reply that arrives in pieces is read on.
+    ''' </summary>
+    Private Shared Function IsWholeDocument(ByVal text As String) As Boolean
+        Try
+            Dim doc As New XmlDocument()
+            doc.XmlResolver = Nothing
+            doc.LoadXml(text)
+            Return True
+        Catch ex As XmlException
+            Return False
+        End Try
+    End Function
 
 End Class

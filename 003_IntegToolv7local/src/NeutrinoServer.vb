@@ -42,16 +42,19 @@ Public Class NeutrinoServer
         Dim CommandFrmTomcat As String
         Try
 
-            ' Blocks until the module connects back. Only one Read is done, so the result must
-            ' arrive in one piece.
+            ' Blocks until the module connects back, then reads until the result is a whole XML
+            ' document or the module closes, and closes the connection.
             Dim ServerTcpClient As TcpClient = lis.AcceptTcpClient()
             Dim serverStream As NetworkStream = ServerTcpClient.GetStream()
             ' The VB array bound is the upper index, so this holds ReceiveBufferSize + 1 bytes.
             Dim data As [Byte]() = New [Byte](ServerTcpClient.ReceiveBufferSize) {}
 
-            Dim bytesRead As Integer = serverStream.Read(data, 0, ServerTcpClient.ReceiveBufferSize)
-
-            CommandFrmTomcat = Text.Encoding.ASCII.GetString(data, 0, bytesRead)
+            Dim bytesRead As Integer
+            Do
+                bytesRead = serverStream.Read(data, 0, ServerTcpClient.ReceiveBufferSize)
+                CommandFrmTomcat += Text.Encoding.ASCII.GetString(data, 0, bytesRead)
+            Loop While bytesRead > 0 And Not IsWholeDocument(CommandFrmTomcat)
+            ServerTcpClient.Close()
 
         Catch ex As Exception
             MessageBox.Show(ex.ToString())
@@ -131,25 +134,41 @@ Public Class NeutrinoServer
         Dim ret As XmlDocument
         Dim RecvBytes As [Byte]() = New [Byte](MAXBUFFERSIZE) {}
         Dim returnData As String = ""
-        ' Reads until no more bytes are buffered. The reply must arrive as one burst, or LoadXml
-        ' gets only part of the document.
+        ' Reads until no more bytes are buffered and the reply is a whole XML document, or the
+        ' server closes.
         Do
             read = nStream.Read(RecvBytes, 0, MAXBUFFERSIZE)
 
             returnData += Text.Encoding.ASCII.GetString(RecvBytes, 0, read)
 
-        Loop While nStream.DataAvailable
+        Loop While nStream.DataAvailable Or (read > 0 And Not IsWholeDocument(returnData))
 
 
         ret = New XmlDocument
         ' With no resolver, external entities and DTDs in the reply are not fetched.
         ret.XmlResolver = Nothing
-        ret.LoadXml(returnData)
-
-        ' Closes the connection opened by Init. The next command opens a new one.
-        tCli.Close()
+        Try
+            ret.LoadXml(returnData)
+        Finally
+            ' Closes the connection opened by Init. The next command opens a new one.
+            tCli.Close()
+        End Try
         Return ret
 
+    End Function
+
+    ''' <summary>
+    ''' True once text holds one whole XML document, so a reply that arrives in pieces is read on.
+    ''' </summary>
+    Friend Shared Function IsWholeDocument(ByVal text As String) As Boolean
+        Try
+            Dim doc As New XmlDocument()
+            doc.XmlResolver = Nothing
+            doc.LoadXml(text)
+            Return True
+        Catch ex As XmlException
+            Return False
+        End Try
     End Function
 
     Public Shared Function Recv_Old() As XmlDocument

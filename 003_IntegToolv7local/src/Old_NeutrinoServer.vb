@@ -56,10 +56,12 @@ Public Class Old_NeutrinoServer
         Dim ret As XmlDocument
         Dim RecvBytes As [Byte]() = New [Byte](MAXBUFFERSIZE) {}
 
-        ' A single Read, so the whole reply must arrive in one segment for LoadXml to succeed.
-        read = nStream.Read(RecvBytes, 0, MAXBUFFERSIZE)
-
-        Dim returnData As String = Text.Encoding.ASCII.GetString(RecvBytes, 0, read)
+        Dim returnData As String = ""
+        ' Reads until the reply is a whole XML document or the server closes.
+        Do
+            read = nStream.Read(RecvBytes, 0, MAXBUFFERSIZE)
+            returnData += Text.Encoding.ASCII.GetString(RecvBytes, 0, read)
+        Loop While read > 0 And Not NeutrinoServer.IsWholeDocument(returnData)
         ret = New XmlDocument
         ret.XmlResolver = Nothing
         ret.LoadXml(returnData)

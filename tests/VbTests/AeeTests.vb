@@ -90,4 +90,10 @@ Public Class AeeTests
         Next
         Assert.Empty(spec._componentInsts.List().Single().ParamList)
     End Sub
+
+    <Fact>
+    Public Sub GlobalRulesAtTheTopEndAtTheFirstComponent()
+        Dim platform = Parsed("rules", "  A.p <= 3;", "Component A {", "parameter p: int;", "}")
+        Assert.Equal("p", platform.Components.Single()._paramList.Single()._name)
+    End Sub
 End Class

@@ -95,4 +95,51 @@ Public Module Helpers
         End While
         Environment.CurrentDirectory = Path.Combine(dir.FullName, relative)
     End Sub
+
+    Public Sub Put(stream As Stream, piece As String)
+        Dim b = Text.Encoding.ASCII.GetBytes(piece)
+        stream.Write(b, 0, b.Length)
+    End Sub
+
+    ''' <summary>
+    ''' Points a class's private shared field (a host or port) at this machine.
+    ''' </summary>
+    Public Sub SetShared(type As Type, name As String, value As Object)
+        type.GetField(name, BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, value)
+    End Sub
+
+    ''' <summary>
+    ''' A server on port that answers one request with pieces, 300 ms apart.
+    ''' </summary>
+    Public Function Answering(port As Integer, ParamArray pieces() As String) As Threading.Tasks.Task
+        Dim lis As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, port)
+        lis.Start()
+        Return Threading.Tasks.Task.Run(Sub()
+                                            Using c = lis.AcceptTcpClient()
+                                                lis.Stop()
+                                                c.GetStream().Read(New Byte(9999) {}, 0, 10000)
+                                                For Each piece In pieces
+                                                    Put(c.GetStream(), piece)
+                                                    Threading.Thread.Sleep(300)
+                                                Next
+                                            End Using
+                                        End Sub)
+    End Function
+
+    ''' <summary>
+    ''' Sends pieces, 300 ms apart, to a listener on port, and gives back what came back until it closed.
+    ''' </summary>
+    Public Function SendInPieces(port As Integer, ParamArray pieces() As String) As Threading.Tasks.Task(Of String)
+        Return Threading.Tasks.Task.Run(Function()
+                                            Using c As New Net.Sockets.TcpClient()
+                                                c.Connect(Net.IPAddress.Loopback, port)
+                                                c.ReceiveTimeout = 5000
+                                                For Each piece In pieces
+                                                    Threading.Thread.Sleep(300)
+                                                    Put(c.GetStream(), piece)
+                                                Next
+                                                Return New StreamReader(c.GetStream()).ReadToEnd()
+                                            End Using
+                                        End Function)
+    End Function
 End Module

@@ -61,4 +61,25 @@ Public Class IntegToolTests
         Dim f As New ITool()
         Assert.Equal({"Load Job file first"}, MessageBoxesOf(Sub() Click(f, "Button1_Click")))
     End Sub
+
+    <Fact>
+    Public Sub ResultsAndRepliesInPiecesAreReadWhole()
+        StartedTool()
+        SendInPieces(8081, "<status code=""0"">", "done</status>")
+        Assert.Equal("<status code=""0"">done</status>", NeutrinoServer.GetTomcatCommand())
+        Try
+            SetShared(GetType(NeutrinoServer), "TomcatServerPort", CUInt(9108))
+            Answering(9108, "<a>", "</a>")
+            NeutrinoServer.SendSequencerCommand(Elem("<task taskowner=""run://localhost:9001""/>"))
+            Assert.Equal("<a></a>", NeutrinoServer.Recv().OuterXml)
+        Finally
+            SetShared(GetType(NeutrinoServer), "TomcatServerPort", CUInt(8080))
+        End Try
+        SetShared(GetType(Old_NeutrinoServer), "ServerHost", "localhost")
+        SetShared(GetType(Old_NeutrinoServer), "ServerPort", CUInt(9108))
+        Answering(9108, "<b>", "</b>")
+        Old_NeutrinoServer.Init()
+        Old_NeutrinoServer.Send(Elem("<task taskowner=""run://localhost:9001""/>"))
+        Assert.Equal("<b></b>", Old_NeutrinoServer.Recv().OuterXml)
+    End Sub
 End Class

@@ -32,4 +32,33 @@ Public Class SoaTests
         Assert.Equal("true", NeutrinoServer.Recv().DocumentElement.GetAttribute("success"))
         Assert.Equal("<a b=""c&amp;d"">e</a>", target.Result)
     End Sub
+
+    <Fact>
+    Public Sub GetTomcatCommandReadsACommandInPiecesAndClosesTheConnection()
+        NeutrinoServer.InitServer()
+        Dim sender = SendInPieces(9001, "<task name=""A"">", "</task>")
+        Assert.Equal("<task name=""A""></task>", NeutrinoServer.GetTomcatCommand())
+        Assert.Equal("", sender.Result)
+    End Sub
+
+    <Fact>
+    Public Sub SendClosesTheLastConnectionAndRecvReadsAReplyInPieces()
+        Dim lis As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 9107)
+        lis.Start()
+        SetShared(GetType(NeutrinoServer), "TomcatServerPort", CUInt(9107))
+        Try
+            NeutrinoServer.SendSequencerResult(0, "done")
+            Using first = lis.AcceptTcpClient()
+                lis.Stop()
+                Answering(9108, "<a>", "</a>")
+                SetShared(GetType(NeutrinoServer), "TomcatServerPort", CUInt(9108))
+                NeutrinoServer.Send(Elem("<q/>"), "rmi://localhost/repository")
+                Assert.Equal("<a></a>", NeutrinoServer.Recv().OuterXml)
+                first.ReceiveTimeout = 5000
+                Assert.EndsWith("<status code=""0"">done</status>", New IO.StreamReader(first.GetStream()).ReadToEnd())
+            End Using
+        Finally
+            SetShared(GetType(NeutrinoServer), "TomcatServerPort", CUInt(8080))
+        End Try
+    End Sub
 End Class
