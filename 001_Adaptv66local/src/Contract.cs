@@ -132,9 +132,7 @@ namespace Adaptv6_6local
 
             _ruleList = new List<PRule>();
             _componentFilename = filename;
-            // The field is always set from the application's shared Adapt form; the ref argument,
-            // which has the same name, is ignored.
-            _adaptForm = Adaptv6_6local.My.MyProject.Forms.Adapt;
+            this._adaptForm = _adaptForm;
             ParsePaceComponent(filename);
 
             // each PParam is a lhs expression with a rhs value of type string
@@ -150,7 +148,7 @@ namespace Adaptv6_6local
 
             _ruleList = new List<PRule>();
             _componentFilename = null; // indicates a customized component
-            _adaptForm = Adaptv6_6local.My.MyProject.Forms.Adapt;
+            this._adaptForm = _adaptForm;
             
         }
 

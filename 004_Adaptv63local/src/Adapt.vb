@@ -168,7 +168,7 @@ Public Class Adapt
         Dim architectures As XmlNodeList = archsComposite.ChildNodes
         Dim ithArch As Architecture
 
-        For i As UInt32 = 0 To architectures.Count - 1
+        For i = 0 To architectures.Count - 1
             Dim ithNode As XmlNode = architectures.Item(i)
             ithArch = New Architecture(ithNode, Me)
             _archs.Add(ithArch)
@@ -381,20 +381,23 @@ Public Class Adapt
     Private Sub ReadInMissions()
         Dim missionFile As StreamReader = New StreamReader(_missionsFilename)
         Dim missionSeg As MissionSegment
-        While missionFile.Peek() >= 0
-            Dim missionLine As String = missionFile.ReadLine
-            ' Each line needs at least four fields separated by ':' or ','. Field 0 is ignored,
-            ' fields 1 and 2 go to the constructor, and field 3 is the benefit. A blank line
-            ' throws IndexOutOfRangeException.
-            Dim cols() As String = missionLine.Split(":,".ToCharArray)
-            missionSeg = New MissionSegment(cols(1).Trim, cols(2).Trim)
-            missionSeg.Benefit = Val(cols(3).Trim)
-            Me._missionsegs.Add(missionSeg)
-            If Not missionSeg.IsRequired Then
-                _optionalmissionsegs.Add(missionSeg)
-            End If
-        End While
-        missionFile.Close()
+        Try
+            While missionFile.Peek() >= 0
+                Dim missionLine As String = missionFile.ReadLine
+                ' Each line needs at least four fields separated by ':' or ','. Field 0 is ignored,
+                ' fields 1 and 2 go to the constructor, and field 3 is the benefit. A blank line
+                ' throws IndexOutOfRangeException.
+                Dim cols() As String = missionLine.Split(":,".ToCharArray)
+                missionSeg = New MissionSegment(cols(1).Trim, cols(2).Trim)
+                missionSeg.Benefit = Val(cols(3).Trim)
+                Me._missionsegs.Add(missionSeg)
+                If Not missionSeg.IsRequired Then
+                    _optionalmissionsegs.Add(missionSeg)
+                End If
+            End While
+        Finally
+            missionFile.Close()
+        End Try
 
     End Sub
 
@@ -402,41 +405,44 @@ Public Class Adapt
         'read in deviceType file
         Dim deviceFile As StreamReader = New StreamReader(_deviceTableFilename)
         Dim newComp As PComponent
-        While deviceFile.Peek() >= 0
-            Dim ln As String = deviceFile.ReadLine
-            ' Fields are split on every single space or tab, so the type name must be the second
-            ' field with exactly one separator before it, e.g. "3 fan".
-            Dim cols() As String = ln.Split((" " & vbTab).ToCharArray)
+        Try
+            While deviceFile.Peek() >= 0
+                Dim ln As String = deviceFile.ReadLine
+                ' Fields are split on every single space or tab, so the type name must be the second
+                ' field with exactly one separator before it, e.g. "3 fan".
+                Dim cols() As String = ln.Split((" " & vbTab).ToCharArray)
 
-            newComp = New PComponent(Me)
-            newComp._name = cols(1).Trim
-            ' Every component type gets a cost parameter, whatever its name.
-            Dim costParam As New PParam("cost", "int") 'defined in grammar file
-            newComp._paramList.Add(costParam)
+                newComp = New PComponent(Me)
+                newComp._name = cols(1).Trim
+                ' Every component type gets a cost parameter, whatever its name.
+                Dim costParam As New PParam("cost", "int") 'defined in grammar file
+                newComp._paramList.Add(costParam)
 
-            'hacking add some more parameters to the core component
-            If String.Compare(newComp._name, "core", True) = 0 Then
-                ' These parameters are the ones CheckMSonArch reads from the core instance.
-                ' ReadInArchitectures skips any device value whose name the type does not declare.
-                Dim weightParam As New PParam("aircraftweight", "double") 'defined in grammar file
-                newComp._paramList.Add(weightParam)
-                Dim fuelparam As New PParam("totalfuel", "double")
-                newComp._paramList.Add(fuelparam)
-                Dim Mparam As New PParam("M_in", "double")
-                newComp._paramList.Add(Mparam)
-                Dim tsfcparam As New PParam("TSFC", "double")
-                newComp._paramList.Add(tsfcparam)
-                Dim thrustParam As New PParam("Thrust_Takeoff_Req", "int")
-                newComp._paramList.Add(thrustParam)
-                Dim numEngParam As New PParam("NumEngines", "int")
-                newComp._paramList.Add(numEngParam)
+                'hacking add some more parameters to the core component
+                If String.Compare(newComp._name, "core", True) = 0 Then
+                    ' These parameters are the ones CheckMSonArch reads from the core instance.
+                    ' ReadInArchitectures skips any device value whose name the type does not declare.
+                    Dim weightParam As New PParam("aircraftweight", "double") 'defined in grammar file
+                    newComp._paramList.Add(weightParam)
+                    Dim fuelparam As New PParam("totalfuel", "double")
+                    newComp._paramList.Add(fuelparam)
+                    Dim Mparam As New PParam("M_in", "double")
+                    newComp._paramList.Add(Mparam)
+                    Dim tsfcparam As New PParam("TSFC", "double")
+                    newComp._paramList.Add(tsfcparam)
+                    Dim thrustParam As New PParam("Thrust_Takeoff_Req", "int")
+                    newComp._paramList.Add(thrustParam)
+                    Dim numEngParam As New PParam("NumEngines", "int")
+                    newComp._paramList.Add(numEngParam)
 
-            End If
+                End If
 
-            _components.Add(newComp)
-            '--------------end of hacking
-        End While
-        deviceFile.Close()
+                _components.Add(newComp)
+                '--------------end of hacking
+            End While
+        Finally
+            deviceFile.Close()
+        End Try
 
     End Sub
 
@@ -1132,10 +1138,8 @@ Public Class Adapt
     Private Sub PrepareCostCalculation()
         Dim costCl As New CostCal
         For Each comp As PComponent In _components
-            ' This is an exact, case-sensitive match on "Core", whereas ReadInComponents matches
-            ' "core" ignoring case. A type named "CORE" gets the core parameters but no cost
-            ' parameters.
-            If comp._name.Equals("Core") Then
+            ' Matches "core" ignoring case, as ReadInComponents does.
+            If String.Compare(comp._name, "core", True) = 0 Then
                 costCl.AddCostParamsInThisComponent(comp)
             End If
 

@@ -10,7 +10,7 @@ Public Class PComponent
     ''' </summary>
     Public Sub New(ByVal filename As String, ByRef _adaptForm As Adapt)
         _componentFilename = filename
-        _adaptForm = Adapt
+        Me._adaptForm = _adaptForm
         ParsePaceComponent(filename)
 
         ' This is needed now due to cost in gap analysis,
@@ -23,7 +23,7 @@ Public Class PComponent
 
     Public Sub New(ByRef _adaptForm As Adapt)
         _componentFilename = Nothing
-        _adaptForm = Adapt
+        Me._adaptForm = _adaptForm
     End Sub
     ''' <summary>
     ''' Every child with a name attribute becomes a parameter of type "string". A missing name
@@ -106,6 +106,7 @@ Public Class PComponent
                 Case "LessThan"
                     operation = "<"
                 Case "Equal"
+                    operation = "="
                 Case Else
                     operation = "="
             End Select

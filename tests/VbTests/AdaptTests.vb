@@ -125,4 +125,12 @@ Public Class AdaptTests
         arch.EPS_ParseArch("a:genX, ctrlX, posA; genY, ctrlY, posB;")
         Assert.Equal(2, Member(arch, "_gcls").Count)
     End Sub
+
+    <Fact>
+    Public Sub ComponentFileRelationsKeepTheirOperator()
+        Dim file = IO.Path.Combine(IO.Path.GetTempPath(), "Pump.xml")
+        IO.File.WriteAllText(file, "<EOConceptProjectItem><Name>Pump</Name><Relations><Relation><OutputParameter name=""flow""/>" &
+                             "<ComparisonOperatorType>Equal</ComparisonOperatorType><ExpressionText>3;</ExpressionText></Relation></Relations></EOConceptProjectItem>")
+        Assert.Equal("flow=3", New PComponent(file, New Adapt())._ruleList.Single().constraint)
+    End Sub
 End Class
