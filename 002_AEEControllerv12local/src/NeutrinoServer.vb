@@ -79,7 +79,7 @@ Public Class NeutrinoServer
                 bytesRead = readStream.Read(data, 0, tli.ReceiveBufferSize)
                 ' Only the bytes this Read filled are decoded.
                 eventData += System.Text.Encoding.ASCII.GetString(data, 0, bytesRead)
-            Loop While bytesRead > 0 And Not IsWholeDocument(eventData)
+            Loop While bytesRead > 0 AndAlso Not IsWholeDocument(eventData)
             tli.Close()
 
             Return eventData
@@ -170,7 +170,7 @@ Public Class NeutrinoServer
         Do
             bytesRead = nStream.Read(recvBuffer, 0, MAXBUFFERSIZE)
             read += (System.Text.Encoding.ASCII.GetString(recvBuffer, 0, bytesRead))
-        Loop While nStream.DataAvailable Or (bytesRead > 0 And Not IsWholeDocument(read))
+        Loop While nStream.DataAvailable OrElse (bytesRead > 0 AndAlso Not IsWholeDocument(read))
 
 
         Dim newPlanDoc As New XmlDocument()

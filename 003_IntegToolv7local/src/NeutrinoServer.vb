@@ -53,7 +53,7 @@ Public Class NeutrinoServer
             Do
                 bytesRead = serverStream.Read(data, 0, ServerTcpClient.ReceiveBufferSize)
                 CommandFrmTomcat += Text.Encoding.ASCII.GetString(data, 0, bytesRead)
-            Loop While bytesRead > 0 And Not IsWholeDocument(CommandFrmTomcat)
+            Loop While bytesRead > 0 AndAlso Not IsWholeDocument(CommandFrmTomcat)
             ServerTcpClient.Close()
 
         Catch ex As Exception
@@ -141,7 +141,7 @@ Public Class NeutrinoServer
 
             returnData += Text.Encoding.ASCII.GetString(RecvBytes, 0, read)
 
-        Loop While nStream.DataAvailable Or (read > 0 And Not IsWholeDocument(returnData))
+        Loop While nStream.DataAvailable OrElse (read > 0 AndAlso Not IsWholeDocument(returnData))
 
 
         ret = New XmlDocument

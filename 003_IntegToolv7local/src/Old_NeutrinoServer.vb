@@ -61,7 +61,7 @@ Public Class Old_NeutrinoServer
         Do
             read = nStream.Read(RecvBytes, 0, MAXBUFFERSIZE)
             returnData += Text.Encoding.ASCII.GetString(RecvBytes, 0, read)
-        Loop While read > 0 And Not NeutrinoServer.IsWholeDocument(returnData)
+        Loop While read > 0 AndAlso Not NeutrinoServer.IsWholeDocument(returnData)
         ret = New XmlDocument
         ret.XmlResolver = Nothing
         ret.LoadXml(returnData)
