@@ -27,9 +27,9 @@ public class Adapt66Tests
     static Adapt Loaded()
     {
         var dir = new DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory);
-        while (!Directory.Exists(Path.Combine(dir.FullName, "001_Adaptv66local/example")))
+        while (!Directory.Exists(Path.Combine(dir.FullName, "Adaptv6_6local/example")))
             dir = dir.Parent;
-        Environment.CurrentDirectory = Path.Combine(dir.FullName, "001_Adaptv66local/example");
+        Environment.CurrentDirectory = Path.Combine(dir.FullName, "Adaptv6_6local/example");
         var f = new Adapt();
         Click(f, "FromXML_Click");
         return f;

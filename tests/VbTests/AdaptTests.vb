@@ -5,7 +5,7 @@ Imports Adaptv6_3local
 ''' </summary>
 Public Class AdaptTests
     Private Function LoadedForm(loadHandler As String) As Adapt
-        UseFolder("004_Adaptv63local/example")
+        UseFolder("Adaptv6_3local/example")
         Dim f As New Adapt()
         Click(f, loadHandler)
         Return f

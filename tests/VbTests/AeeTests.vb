@@ -6,7 +6,7 @@ Imports AeeRule = AEEControllerv1_2local.Rule
 ''' </summary>
 Public Class AeeTests
     Private Shared Function LoadedTool() As ITool
-        UseFolder("002_AEEControllerv12local/example")
+        UseFolder("AEEControllerv1_2local/example")
         Dim tool As New ITool()
         tool._components.Add(New PComponent("Core.xml", tool))
         tool._components.Add(New PComponent("Fan.xml", tool))
@@ -27,7 +27,7 @@ Public Class AeeTests
 
     <Fact>
     Public Sub ReadsTheTinyCslPlatform()
-        UseFolder("002_AEEControllerv12local/example")
+        UseFolder("AEEControllerv1_2local/example")
         Dim platform As New Platform()
         platform.ReadInTinyCSL("engine.tcsl")
         Assert.Equal({"Core", "Fan"}, platform.Components.Select(Function(c) c._name))

@@ -35,7 +35,7 @@ Public Module Helpers
     ''' </summary>
     Public Sub StartStandIn()
         If _standIn IsNot Nothing Then Return
-        UseFolder("004_Adaptv63local/example")
+        UseFolder("Adaptv6_3local/example")
         Dim lis As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 8080)
         lis.Start()
         Dim repository As String = Environment.CurrentDirectory
@@ -86,7 +86,7 @@ Public Module Helpers
     End Function
 
     ''' <summary>
-    ''' Makes the given folder of the checkout (e.g. "004_Adaptv63local/example") the working folder.
+    ''' Makes the given folder of the checkout (e.g. "Adaptv6_3local/example") the working folder.
     ''' </summary>
     Public Sub UseFolder(relative As String)
         Dim dir As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)

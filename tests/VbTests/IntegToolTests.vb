@@ -25,7 +25,7 @@ Public Class IntegToolTests
 
     <Fact>
     Public Sub LoadJobFileListsTheScript()
-        UseFolder("003_IntegToolv7local/example")
+        UseFolder("IntegToolv7local/example")
         Dim f As New ITool()
         Click(f, "Button2_Click_1")
         Assert.Equal({"Job script: adaptability", "<task name=""Adapt"" taskowner=""run://localhost:9001"" />"},
