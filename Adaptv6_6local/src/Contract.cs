@@ -165,11 +165,11 @@ namespace Adaptv6_6local
                 this._name = attr_name.Value.ToString();
 
 
-            XmlNode attr = compXML.FirstChild;
+            XmlNode child = compXML.FirstChild;
 
-            while (attr != null)
+            while (child != null)
             {
-                attr_name = attr.Attributes["name"];
+                attr_name = child.Attributes["name"];
                 if (attr_name != null)
                 {
                     string name = attr_name.Value.ToString();
@@ -179,7 +179,7 @@ namespace Adaptv6_6local
                     _paramList.Add(pParam);
                 }
 
-                attr = attr.NextSibling;
+                child = child.NextSibling;
             }
         }
         // ================ Parse Component File in PACE format .spec
@@ -214,23 +214,21 @@ namespace Adaptv6_6local
             XmlNodeList rules = xmlDoc.GetElementsByTagName("Relation");
             foreach (XmlNode rule in rules)
             {
-                String lhs = String.Empty;
-                XmlNode lhs_ = rule.SelectSingleNode("OutputParameter");
+                XmlNode outputParam = rule.SelectSingleNode("OutputParameter");
                 // The output parameter's name is taken from its first attribute, whatever that
                 // attribute is called.
-                lhs = lhs_.Attributes[0].Value;
+                String lhs = outputParam.Attributes[0].Value;
 
-                XmlNode comp_ = rule.SelectSingleNode("ComparisonOperatorType");
+                XmlNode operatorNode = rule.SelectSingleNode("ComparisonOperatorType");
                 // A relation without a comparison operator is ignored, so only constraint rules
                 // reach _ruleList.
-                if (comp_ == null)
+                if (operatorNode == null)
                 {
                     continue;   // Ignore utility rule
                 }
 
-                string comp = comp_.InnerText;
                 string oper = string.Empty;
-                switch (comp)
+                switch (operatorNode.InnerText)
                 {
                     case "GreaterThan":
                         oper = ">";
@@ -253,8 +251,7 @@ namespace Adaptv6_6local
                         break;
                 }
 
-                XmlNode rhs_ = rule.SelectSingleNode("ExpressionText");
-                string rhs = rhs_.InnerText;
+                string rhs = rule.SelectSingleNode("ExpressionText").InnerText;
                 // Only one trailing semicolon is removed.
                 if (rhs.EndsWith(";"))
                 {
@@ -293,7 +290,6 @@ namespace Adaptv6_6local
         public String constraint;
         public Rule( String constr )// for contract only
         {
-            constraint = "";
             constraint = constr;
         }
     }
@@ -385,7 +381,7 @@ namespace Adaptv6_6local
         List<bool> missionsegselect;
         int curAdapt;
         public Adapt adaptForm;
-        public const int MAXCOST = 2147483647;
+        public const int MAXCOST = int.MaxValue;
         public double algo2supportedReqMissions;
         public double algo2supportedOptionalMissons;
 
@@ -605,15 +601,13 @@ namespace Adaptv6_6local
         // run
         public int Adaptibility(ref List<MissionSegment> missionsegs)
         {
-            int engBenefit = 1;
-
             // Each missseg has a selection attribute
             UInt32 msgnum = (UInt32) missionsegs.Count;
             // Starts at 1 and runs to msgnum inclusive, so exactly msgnum flags are appended, one
             // per mission segment. The list is cleared first, so every call starts from the same
             // flags.
             missionsegselect.Clear();
-            for ( UInt32 ij = (UInt32) engBenefit; ij <= msgnum; ij++ )
+            for ( UInt32 i = 1; i <= msgnum; i++ )
             {
                 missionsegselect.Add(false); // by default, these are not supported
             }
@@ -631,13 +625,13 @@ namespace Adaptv6_6local
         // makes subsets of missionsegselect from empty to full   
         // Shared architectures across missions are considered in CostForMSC method
 
-        private void CalAdapt(object mssize)
+        private void CalAdapt(int mssize)
         {
             // Enumerates all 2^n true/false assignments of missionsegselect by fixing the highest
             // index and recursing on the rest; each full assignment is scored once by
             // CalAdaptInDetail. Example: with 3 segments this yields 8 calls, one of them
             // all-false.
-            if ( Operators.ConditionalCompareObjectEqual(mssize, 1, false) )
+            if ( mssize == 1 )
             {
                 this.missionsegselect[0] = true;
                 this.CalAdaptInDetail(ref missionsegselect);
@@ -648,10 +642,10 @@ namespace Adaptv6_6local
                 // Index mssize-1 is the last slot still free at this depth; it is set, recursed
                 // on, then cleared and recursed again, so every slot is back to false when the
                 // call returns.
-                this.missionsegselect[Conversions.ToInteger(Operators.SubtractObject(mssize, 1 ))] = true;
-                this.CalAdapt(Operators.SubtractObject(mssize, 1));
-                this.missionsegselect[Conversions.ToInteger(Operators.SubtractObject(mssize, 1))] = false;
-                this.CalAdapt(Operators.SubtractObject(mssize, 1));
+                this.missionsegselect[mssize - 1] = true;
+                this.CalAdapt(mssize - 1);
+                this.missionsegselect[mssize - 1] = false;
+                this.CalAdapt(mssize - 1);
             }
         }
 
@@ -659,40 +653,40 @@ namespace Adaptv6_6local
         // missionsegselect indicates which element is taken
         private void CalAdaptInDetail(ref List<bool> missionsegselect)
         {
-            int suma, sumb;
-            string txt2, txt3;
-            int NewVal;
+            int benefit, archCost;
+            string mscstring, debugString;
+            int contrib;
 
             // The all-false subset carries no mission and is skipped, so with n segments only 2^n
             // - 1 subsets reach the debug list.
             if (allFcases( ref missionsegselect ))
                 return;
 
-            txt3 = OutputMissionSegCombination(ref missionsegselect);
-            txt2 = "MSC: " + txt3 + ".";
+            mscstring = OutputMissionSegCombination(ref missionsegselect);
+            debugString = "MSC: " + mscstring + ".";
 
             if (!SupportThisMSCombination(ref missionsegselect))
-                txt2 += " not supported,";
+                debugString += " not supported,";
             
             // Process the benefit
-            suma = MSCombination.Benefit( ref missionsegselect, ref adaptForm._optionalmissionsegs );
+            benefit = MSCombination.Benefit( ref missionsegselect, ref adaptForm._optionalmissionsegs );
 
             // Process the cost
-            sumb = Costs( ref missionsegselect, ref adaptForm._optionalmissionsegs, ref adaptForm._archs );
+            archCost = Costs( ref missionsegselect, ref adaptForm._optionalmissionsegs, ref adaptForm._archs );
 
             // MAXCOST means no other architecture supports this subset; the subset is reported but
             // adds nothing to curAdapt, rather than subtracting int.MaxValue.
-            if (sumb == MAXCOST)
-                txt2 += " cost inf, ";
+            if (archCost == MAXCOST)
+                debugString += " cost inf, ";
             else
             {
                 // Example: benefit 50 and reconfiguration cost 30 add 20 to curAdapt; a cost above
                 // the benefit makes the contribution negative.
-                NewVal = suma - sumb;
-                curAdapt += NewVal;
-                txt2 += " contributes " + Conversions.ToString(suma) + "-" + Conversions.ToString(sumb) + "=" + Conversions.ToString(NewVal);
+                contrib = benefit - archCost;
+                curAdapt += contrib;
+                debugString += " contributes " + Conversions.ToString(benefit) + "-" + Conversions.ToString(archCost) + "=" + Conversions.ToString(contrib);
             }
-            adaptForm.DebugBox.Items.Add(txt2);
+            adaptForm.DebugBox.Items.Add(debugString);
 
         }
 
@@ -711,15 +705,13 @@ namespace Adaptv6_6local
         private string OutputMissionSegCombination( ref List<bool> msselected )
         {
             string str = string.Empty;
-            int msselectedCount = msselected.Count;
-            int ig;
             MissionSegment currmseg;
 
-            for (ig = 0; ig < msselectedCount; ig = ig + 1)
+            for (int pointer = 0; pointer < msselected.Count; pointer++)
             {
-                if (msselected[ig])
+                if (msselected[pointer])
                 {
-                    currmseg = adaptForm._optionalmissionsegs[ig];
+                    currmseg = adaptForm._optionalmissionsegs[pointer];
                     if (string.IsNullOrEmpty(str))
                         str = currmseg.Name;
                     else
@@ -770,13 +762,13 @@ namespace Adaptv6_6local
 
             // Gather the costs across architectures
             min = MAXCOST;
-            foreach (Architecture acrhj in allArchs)
+            foreach (Architecture archj in allArchs)
             {
                 // Exclude comparison to itself
-                if (!acrhj.Equals(this) && acrhj.SupportThisMSCombination(ref missionsegselect))  
+                if (!archj.Equals(this) && archj.SupportThisMSCombination(ref missionsegselect))  
                 {
                     Architecture self = this;
-                    Architecture other = acrhj;
+                    Architecture other = archj;
                     int dist = CostForMSC(ref self, ref other, ref missionsegselect, ref optMS);
                     if (min > dist)
                         min = dist;                    
@@ -824,22 +816,22 @@ namespace Adaptv6_6local
                         return 0;
                     }
 
-                    UInt32 r1c = comp.Cost();
-                    UInt32 rjc = existsComp.Cost();
+                    UInt32 rjc = comp.Cost();
+                    UInt32 r1c = existsComp.Cost();
 
-                    UInt32 differnceincost;
-                    // Comparison is done in UInt32 so that r1c - rjc runs only when it cannot go
+                    UInt32 differenceincost;
+                    // Comparison is done in UInt32 so that rjc - r1c runs only when it cannot go
                     // below zero.
-                    if (r1c < rjc)  // arj is less expensive than ar1
+                    if (rjc < r1c)  // arj is less expensive than ar1
                     {
-                        differnceincost = 0; // Shrink the subsystem (e.g. 128mb SDRAM to 64 mb SDRAM)
+                        differenceincost = 0; // Shrink the subsystem (e.g. 128mb SDRAM to 64 mb SDRAM)
                         // Does not need to change the quantity of the irem. Try to minimize the number of supptes needed
                     }
                     else
-                        differnceincost = r1c - rjc;
+                        differenceincost = rjc - r1c;
                     // Cost values above int.MaxValue become negative when cast, which would lower
                     // the total.
-                    totalcost += (int)differnceincost;
+                    totalcost += (int)differenceincost;
                 }
 
                 else
@@ -902,15 +894,13 @@ namespace Adaptv6_6local
 
         private List<PComponentInst> EngineGetAllComponentInsts()
         {
-            List<PComponentInst> gcl = new List<PComponentInst>();
-            PComponentInst component;
-            foreach (PComponentInst collection in this._components.Values)
+            List<PComponentInst> componentInsts = new List<PComponentInst>();
+            foreach (PComponentInst component in this._components.Values)
             {
-                component = collection;
-                gcl.Add(component);
+                componentInsts.Add(component);
             }
 
-            return gcl;
+            return componentInsts;
         }
         private List<PComponentInst> GCLGetAllComponentInsts()
         {
