@@ -54,7 +54,7 @@ Public Class PComponent
         node = root.SelectSingleNode("/EOConceptProjectItem/Name")
         _name = node.InnerText
         nList = root.SelectNodes("/EOConceptProjectItem/Parameters/Parameter")
-        For Each xnode As Object In nList
+        For Each xnode As XmlNode In nList
             Dim stype As String
             Dim nodeName As XmlNode = xnode.SelectSingleNode("Name")
             Dim nodeValueType As XmlNode = xnode.SelectSingleNode("ValueType")
@@ -72,7 +72,7 @@ Public Class PComponent
 
         ' GetElementsByTagName finds Relation elements at any depth, unlike the absolute XPath
         ' used for parameters.
-        For Each xnode As Object In nListRules
+        For Each xnode As XmlNode In nListRules
 
             Dim outputParamName As String = String.Empty
 
@@ -339,9 +339,8 @@ Public Class Platform
 
         ' Consecutive delimiters leave empty entries, which is why the Utility lookups skip empty
         ' strings.
-        Dim myDelimiters() As Char = New Char() {" "c, Chr(9), ":"c, ";"c}
+        Dim myDelimiters() As Char = New Char() {" "c, vbTab, ":"c, ";"c}
         Dim myStrs() As String = oneline.Split(myDelimiters)
-        Dim iotype As String = String.Empty
         Dim pname As String = String.Empty
         Dim vartype As String = String.Empty
         Dim ptype As String = String.Empty
@@ -388,9 +387,9 @@ Public Class Platform
             And vartype.Equals("var", StringComparison.OrdinalIgnoreCase) Then
                 ' For "input var speed: int;" the third token "speed" becomes the name and the
                 ' fourth "int" the data type.
-                iotype = Utility.FindNthNonEmptyString(myStrs, 3)
-                pname = Utility.FindNthNonEmptyString(myStrs, 4)
-                Dim tparam As New PParam(iotype, pname)
+                pname = Utility.FindNthNonEmptyString(myStrs, 3)
+                ptype = Utility.FindNthNonEmptyString(myStrs, 4)
+                Dim tparam As New PParam(pname, ptype)
                 If Not curComp Is Nothing Then
                     curComp._paramList.Add(tparam)
                 End If
@@ -561,7 +560,7 @@ Public Class SystemSpec
     ''' then added to the list.
     ''' </summary>
     Public Sub ParseSystemSpecOneline(ByVal oneline As String)
-        Dim myDelimiters() As Char = New Char() {" "c, Chr(9)}
+        Dim myDelimiters() As Char = New Char() {" "c, vbTab}
         Dim myStrs() As String = oneline.Split(myDelimiters)
 
         If String.IsNullOrEmpty(oneline.Trim) Then
@@ -628,7 +627,7 @@ Public Class SystemSpec
             If curword.Contains("constraint") Then
                 ' Tabs, spaces and ":()=." all split, so only the third, fifth and ninth non-empty
                 ' tokens are read as instance, parameter and value.
-                Dim trimmedparams() As String = oneline.Split((Chr(9) + " " + ":()=.").ToCharArray())
+                Dim trimmedparams() As String = oneline.Split((vbTab + " " + ":()=.").ToCharArray())
                 Dim instancename As String = Utility.FindNthNonEmptyString(trimmedparams, 3)
                 Dim parmname As String = Utility.FindNthNonEmptyString(trimmedparams, 5)
                 ' Val gives 0 for text that does not start with a number.

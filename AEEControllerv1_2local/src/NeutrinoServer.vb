@@ -105,7 +105,7 @@ Public Class NeutrinoServer
             Dim contentLengthStr = "Content-Length: " + n.OuterXml.Length.ToString
             ' Content-Length counts characters; ASCII encoding writes one byte per character and
             ' turns non-ASCII into "?", so the count still matches the bytes sent.
-            Dim str As String = "POST " + postStr + Chr(13) + Chr(10) + contentLengthStr + Chr(13) + Chr(10) + Chr(13) + Chr(10) + n.OuterXml
+            Dim str As String = "POST " + postStr + vbCrLf + contentLengthStr + vbCrLf + vbCrLf + n.OuterXml
             Dim sendBytes As Byte() = System.Text.Encoding.ASCII.GetBytes(str)
 
 
@@ -141,7 +141,7 @@ Public Class NeutrinoServer
             ' this case is a jetty server receiving the stream at a servlet "/msgs" on the other end
             Dim contentLengthStr = "Content-Length: " + n.OuterXml.Length.ToString
             ' The request target is the element's "taskowner" attribute.
-            Dim str As String = "POST " + n.GetAttribute("taskowner").ToString + Chr(13) + Chr(10) + contentLengthStr + Chr(13) + Chr(10) + Chr(13) + Chr(10) + n.OuterXml
+            Dim str As String = "POST " + n.GetAttribute("taskowner").ToString + vbCrLf + contentLengthStr + vbCrLf + vbCrLf + n.OuterXml
             Dim sendBytes As Byte() = System.Text.Encoding.ASCII.GetBytes(str)
 
             nStream.Write(sendBytes, 0, sendBytes.Length)

@@ -602,7 +602,7 @@ Public Class Adapt
             Return Nothing
         End If
 
-        Dim bestArch As Object = Nothing
+        Dim bestArch As Architecture = Nothing
         Dim minArchCost As Double = System.Double.MaxValue
         For Each archcost As KeyValuePair(Of Architecture, UInt32) In archsWithinCostThreshold
             ' Strict less-than keeps the first cheapest architecture enumerated when several share
@@ -1296,9 +1296,8 @@ Public Class Adapt
     End Sub
 
     Private Sub ReadInPaceComponent(ByVal compFile As String)
-        Dim doc As String = compFile
         'read in comp//deal with a kind of definition each time.
-        Dim newComp As New PComponent(doc, Me)
+        Dim newComp As New PComponent(compFile, Me)
         Me.AddToCompList(newComp)
     End Sub
 

@@ -18,11 +18,11 @@ Public Class Architecture
 
     Public adaptForm As Adapt
     ''' <summary>
-    ''' Equal to Integer.MaxValue. Costs returns it when no other architecture supports a
-    ''' combination, and CalAdaptInDetail then leaves that combination out. A real cost sum reaching
-    ''' this value would be treated the same way.
+    ''' Costs returns it when no other architecture supports a combination, and CalAdaptInDetail
+    ''' then leaves that combination out. A real cost sum reaching this value would be treated the
+    ''' same way.
     ''' </summary>
-    Public Const MAXCOST = 2147483647
+    Public Const MAXCOST = Integer.MaxValue
     Public algo2supportedReqMissions As Double = 0
     Public algo2supportedOptionalMissons As Double = 0
 
@@ -169,7 +169,7 @@ Public Class Architecture
     ''' Sets each flag True, then False, and recurses, so all 2^n combinations reach
     ''' CalAdaptInDetail. With 3 segments that is 8 visits, 7 of them non-empty.
     ''' </summary>
-    Private Sub CalAdapt(ByVal mssize)
+    Private Sub CalAdapt(ByVal mssize As Integer)
         If mssize = 1 Then
             missionsegselect.Item(0) = True
             CalAdaptInDetail(missionsegselect)

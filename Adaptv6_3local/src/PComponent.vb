@@ -66,7 +66,7 @@ Public Class PComponent
         Dim oneNode As XmlNode = componentElem.SelectSingleNode("/EOConceptProjectItem/Name")
         _name = oneNode.InnerText
         Dim paramListNodes As XmlNodeList = componentElem.SelectNodes("/EOConceptProjectItem/Parameters/Parameter")
-        For Each param In paramListNodes
+        For Each param As XmlNode In paramListNodes
             Dim paramName As XmlNode = param.SelectSingleNode("Name")
             Dim paramType As XmlNode = param.SelectSingleNode("ValueType")
             ' Takes the second token of a type name split on '.' or ','. For example
@@ -81,7 +81,7 @@ Public Class PComponent
         ' Searches the whole document, not just under the root path used above.
         Dim ruleNodeList As XmlNodeList = xmlD.GetElementsByTagName("Relation")
 
-        For Each rule In ruleNodeList
+        For Each rule As XmlNode In ruleNodeList
 
             Dim ruleInequal As String = String.Empty
             Dim outputParam As XmlNode = rule.SelectSingleNode("OutputParameter")
