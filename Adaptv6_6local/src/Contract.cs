@@ -729,13 +729,12 @@ namespace Adaptv6_6local
             UInt32 pc;
             MissionSegment currmseg;
 
-            uint ifrom = 0;
             uint optmsegcount = (uint)(missionsegselect.Count - 1);
 
             // Index i of the flag list is matched to _optionalmissionsegs[i], so both lists must
             // have the same order and the optional list must be at least as long. With an empty
             // flag list, Count - 1 wraps to uint.MaxValue and the loop would index out of range.
-            for (pc = ifrom; pc <= optmsegcount; pc = pc + 1)
+            for (pc = 0; pc <= optmsegcount; pc = pc + 1)
             {
                 if (missionsegselect[(int)pc])
                 {
