@@ -870,15 +870,15 @@ namespace Adaptv6_6local
         // Used for Paces old data
         public int EPS_CostForMSC(ref Architecture arch1, ref Architecture archj, ref List<bool> msselect, ref List<MissionSegment> optMS)
         {
-            List<PComponentInst> gclist1 = arch1.GetAllComponentInsts();
-            List<PComponentInst> gclist2 = archj.GetAllComponentInsts();
+            List<PComponentInst> compInstList1 = arch1.GetAllComponentInsts();
+            List<PComponentInst> compInstList2 = archj.GetAllComponentInsts();
             int extracost = 0;
 
-            foreach (PComponentInst c in gclist2)
+            foreach (PComponentInst c in compInstList2)
             {                
                 // List.Contains compares references here, so a component counts as present only if
                 // it is the very same instance object.
-                if ( !gclist1.Contains( c ) )
+                if ( !compInstList1.Contains( c ) )
                     extracost += (int) c.Cost();
             }
 
@@ -903,22 +903,22 @@ namespace Adaptv6_6local
         }
         private List<PComponentInst> GCLGetAllComponentInsts()
         {
-            List<PComponentInst> gcl = new List<PComponentInst>();
+            List<PComponentInst> componentInsts = new List<PComponentInst>();
 
             foreach (GCL eachgcl in _gcls)
             {
                 PComponentInst comp = eachgcl._generator;
-                if (!gcl.Contains(comp))
-                    gcl.Add(comp);
+                if (!componentInsts.Contains(comp))
+                    componentInsts.Add(comp);
                 comp = eachgcl._load;
-                if (!gcl.Contains(comp))
-                    gcl.Add(comp);
+                if (!componentInsts.Contains(comp))
+                    componentInsts.Add(comp);
                 comp = eachgcl._connection;
-                if (!gcl.Contains(comp))
-                    gcl.Add(comp);
+                if (!componentInsts.Contains(comp))
+                    componentInsts.Add(comp);
             }
 
-            return gcl;
+            return componentInsts;
         }
 
     }
